@@ -123,7 +123,7 @@ Err_Notice:
         For Each di In dirInf.GetDirectories()
 
             ' Compares the folder's name, so every folder with this name is skipped, at any depth.
-            If di.ToString() <> "System Volume Information" Then
+            If di.Name <> "System Volume Information" Then
                 folderSize += GetFolderSize(di)
             End If
 
