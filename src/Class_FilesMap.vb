@@ -42,6 +42,8 @@ Public Class Class_FilesMap
                                     "</FilesMap>"
         'xmlDocにXMLファイルのテキストを設定する
         xmlDoc.LoadXml(xmlString)
+        ' Windows refuses to overwrite a hidden file, so an existing one loses that attribute first.
+        If File.Exists("FilesMap.xml") Then File.SetAttributes("FilesMap.xml", File.GetAttributes("FilesMap.xml") And Not FileAttributes.Hidden)
         xmlDoc.Save("FilesMap.xml") 'XMLファイル名
         ' 2 is the Hidden attribute. The file goes in the current directory and replaces any
         ' existing one.
@@ -123,8 +125,12 @@ Err_Notice:
         For Each di In dirInf.GetDirectories()
 
             ' Compares the folder's name, so every folder with this name is skipped, at any depth.
+            ' A subfolder that can't be read, such as another user's, is left out of the total.
             If di.Name <> "System Volume Information" Then
-                folderSize += GetFolderSize(di)
+                Try
+                    folderSize += GetFolderSize(di)
+                Catch ex As UnauthorizedAccessException
+                End Try
             End If
 
         Next

@@ -82,11 +82,18 @@ Public Class FilesMapTests
     End Sub
 
     <Fact>
-    Public Sub GetFolderSizeLeavesOutSystemVolumeInformation()
+    Public Sub GetFolderSizeLeavesOutSystemVolumeInformationAndUnreadableFolders()
         MakeFile("a.bin", 100)
         MakeFile(Path.Combine("sub", "b.bin"), 20)
         MakeFile(Path.Combine("sub", "System Volume Information", "d.bin"), 1000)
-        Assert.Equal(120.0, Class_FilesMap.GetFolderSize(New DirectoryInfo(Root)))
+        MakeFile(Path.Combine("sub", "locked", "e.bin"), 1)
+        ' Unreadable only without root's capability to bypass permissions, which the test command drops.
+        Process.Start("chmod", "000 " & Path.Combine(Root, "sub", "locked")).WaitForExit()
+        Try
+            Assert.Equal(120.0, Class_FilesMap.GetFolderSize(New DirectoryInfo(Root)))
+        Finally
+            Process.Start("chmod", "700 " & Path.Combine(Root, "sub", "locked")).WaitForExit()
+        End Try
     End Sub
 
     <Theory>
