@@ -45,9 +45,8 @@ Public Class Class_FilesMap
         ' Windows refuses to overwrite a hidden file, so an existing one loses that attribute first.
         If File.Exists("FilesMap.xml") Then File.SetAttributes("FilesMap.xml", File.GetAttributes("FilesMap.xml") And Not FileAttributes.Hidden)
         xmlDoc.Save("FilesMap.xml") 'XMLファイル名
-        ' 2 is the Hidden attribute. The file goes in the current directory and replaces any
-        ' existing one.
-        System.IO.File.SetAttributes("FilesMap.xml", 2) '隠しファイル属性付与
+        ' The file goes in the current directory and replaces any existing one.
+        System.IO.File.SetAttributes("FilesMap.xml", FileAttributes.Hidden) '隠しファイル属性付与
     End Sub
 
     '再帰関数　フォルダ内のファイル名・容量を取得している関数です。
