@@ -35,7 +35,7 @@ Public Class Class_FilesMap
     Public Shared Sub NewXML()
         Dim xmlDoc As New XmlDocument
         'XMLファイルのテキストを作成する()
-        Dim xmlString As Object = "<?xml version=" & """" & "1.0" & """" & " encoding=" & """" & "utf-8" & """" & " ?>" & _
+        Dim xmlString As String = "<?xml version=" & """" & "1.0" & """" & " encoding=" & """" & "utf-8" & """" & " ?>" & _
                                     "<FilesMap>" & _
                                     "<driveconf>False</driveconf>" & _
                                     "<fstyle>MBlue</fstyle>" & _
