@@ -13,9 +13,7 @@ Public Class Class_FilesMap
 
         Dim disk As New System.Management.ManagementObject(str)
 
-        Dim size As ULong = DirectCast(disk.Properties("FreeSpace").Value, ULong)
-
-        Return size
+        Return DirectCast(disk.Properties("FreeSpace").Value, ULong)
 
     End Function
 
@@ -26,9 +24,7 @@ Public Class Class_FilesMap
 
         Dim disk As New System.Management.ManagementObject(str)
 
-        Dim size As ULong = DirectCast(disk.Properties("Size").Value, ULong)
-
-        Return size
+        Return DirectCast(disk.Properties("Size").Value, ULong)
 
     End Function
 
@@ -141,8 +137,7 @@ Err_Notice:
     ''' Returns size minus size2, for example total 500 and free 200 give 300 used.
     ''' </summary>
     Public Shared Function GetUnitLong(ByVal size As Double, ByVal size2 As Double) As Double
-        Dim lgsize As Double = size - size2
-        Return lgsize
+        Return size - size2
     End Function
 
     Public Shared Function GetUnit(ByVal size As Double) As String
